@@ -140,12 +140,11 @@ Partial Public Class Form1
 
         ' Random.Next excludes its upper bound, so the step is 1 to 4 and the start is at least 0.
         SkipValue = RandomGen.Next(1, 5)
-        ' Math.Max keeps the upper bound at 1 or more when the list holds no more words than
-        ' requested. With 50 words and 10 requested, the start falls in 0 to 39.
-        Dim Start As Integer = RandomGen.Next(0, Math.Max(1, WordList.Count - NumberOfWords))
+        ' The start leaves room for every requested word at this step, and Math.Max keeps the upper
+        ' bound at 1 or more when the list is too short for that. With 50 words, 10 requested and
+        ' step 4, the start falls in 0 to 13, so the last word is at 49 at most.
+        Dim Start As Integer = RandomGen.Next(0, Math.Max(1, WordList.Count - (NumberOfWords - 1) * SkipValue))
 
-        ' A large start or step can run off the end first. For example, start 39 with step 4
-        ' yields only 39, 43 and 47, so SelectedWords may hold fewer than NumberOfWords.
         For i As Integer = Start To WordList.Count - 1 Step SkipValue
             SelectedWords.Add(WordList(i))
             If SelectedWords.Count >= NumberOfWords Then Exit For
@@ -206,6 +205,7 @@ Partial Public Class Form1
         CorrectCount = 0
         WrongCount = 0
         FaceType = 0
+        drawPanel.Invalidate()
 
         Integer.TryParse(txtWordCount.Text, NumberOfWords)
         If NumberOfWords > 10 Then NumberOfWords = 10
