@@ -27,10 +27,12 @@ Public Class Form1Tests
             CType(Value("btnStart"), Button).PerformClick()
         End Sub
 
-        ''' <summary>Pumps until the answer box shows, then returns the word being asked.</summary>
+        ''' <summary>Pumps until the next word has shown and hidden again, and returns it.</summary>
         Public Function AskedWord() As String
-            PumpUntil(Function() CType(Value("txtAnswer"), Control).Visible)
-            Return CStr(Value("CurrentWord"))
+            PumpUntil(Function() Text("lblWord") <> "")
+            Dim shown = Text("lblWord")
+            PumpUntil(Function() Text("lblWord") = "")
+            Return shown
         End Function
 
         Public Sub Answer(text As String)
@@ -89,12 +91,11 @@ Public Class Form1Tests
         Using game As New Game()
             game.Start(level, 1)
             Assert.Equal("Get Ready...", game.Text("lblStatus"))
-            game.PumpUntil(Function() game.Text("lblWord") <> "")
-            Dim shown = game.Text("lblWord")
+            Dim shown = game.AskedWord()
 
-            Assert.Equal(shown, game.AskedWord())
+            Assert.Equal(game.Value("CurrentWord"), shown)
             Assert.Contains(shown, IO.File.ReadAllLines(fileName))
-            Assert.Equal("", game.Text("lblWord"))
+            Assert.True(CType(game.Value("txtAnswer"), Control).Visible)
         End Using
     End Sub
 
@@ -133,6 +134,49 @@ Public Class Form1Tests
             game.PumpUntil(Function() game.Text("lblScore") <> "")
             Assert.Equal(String.Join(Environment.NewLine, "SCOREBOARD", "", "Words: 2", "Correct: 1", "Wrong: 1", "Percent: 50%"),
                          game.Text("lblScore"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StartClearsTheFaceOfTheLastRound()
+        Using game As New Game()
+            game.Start(4, 1)
+            game.Answer(game.AskedWord())
+            game.PumpUntil(Function() game.Text("lblScore") <> "")
+            Dim painted As New List(Of Integer)
+            AddHandler CType(game.Value("drawPanel"), Panel).Paint, Sub(sender, e) painted.Add(CInt(game.Value("FaceType")))
+
+            game.Start(4, 1)
+            game.AskedWord()
+            Assert.Contains(0, painted)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StartSelectsEveryWordAskedForInStepsOfOneSize()
+        Dim list = IO.File.ReadAllLines("spell1.dat")
+        Dim steps As New HashSet(Of Integer)
+        Using game As New Game()
+            Dim sinceLastClick = Stopwatch.StartNew()
+            Try
+                For click = 1 To 200
+                    game.Start(1, 10)
+                    sinceLastClick.Restart()
+                    Dim indices = CType(game.Value("SelectedWords"), List(Of String)).Select(Function(w) Array.IndexOf(list, w)).ToList()
+
+                    Assert.Equal(10, indices.Count)
+                    Assert.DoesNotContain(-1, indices)
+                    Dim stepSize = indices(1) - indices(0)
+                    Assert.Equal(CInt(game.Value("SkipValue")), stepSize)
+                    Assert.All(Enumerable.Range(1, 9), Sub(i) Assert.Equal(stepSize, indices(i) - indices(i - 1)))
+                    steps.Add(stepSize)
+                    If steps.Count = 4 Then Exit For
+                Next
+            Finally
+                ' Each click left a word pending on its own timers; let them all finish.
+                game.PumpUntil(Function() sinceLastClick.ElapsedMilliseconds > 3500)
+            End Try
+            Assert.Equal(4, steps.Count)
         End Using
     End Sub
 
