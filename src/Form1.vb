@@ -153,13 +153,13 @@ Partial Public Class Form1
 
     Private Sub ShowFinalScore()
         Dim Percent As Integer = 0
-        If NumberOfWords > 0 Then
+        If SelectedWords.Count > 0 Then
             ' CInt rounds to the nearest integer, so 2 of 3 gives 66.67, shown as 67.
-            Percent = CInt((CorrectCount / NumberOfWords) * 100)
+            Percent = CInt((CorrectCount / SelectedWords.Count) * 100)
         End If
 
         lblScore.Text = "SCOREBOARD" & Environment.NewLine & Environment.NewLine &
-                        "Words: " & NumberOfWords & Environment.NewLine &
+                        "Words: " & SelectedWords.Count & Environment.NewLine &
                         "Correct: " & CorrectCount & Environment.NewLine &
                         "Wrong: " & WrongCount & Environment.NewLine &
                         "Percent: " & Percent & "%"
@@ -209,6 +209,7 @@ Partial Public Class Form1
 
         Integer.TryParse(txtWordCount.Text, NumberOfWords)
         If NumberOfWords > 10 Then NumberOfWords = 10
+        If NumberOfWords < 1 Then NumberOfWords = 1
 
         LoadWords()
         If WordList.Count = 0 Then

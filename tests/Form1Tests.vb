@@ -138,6 +138,23 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
+    Public Sub ScoreboardCountsTheWordsPlayedWhenTheListIsShorterThanAskedFor()
+        Dim list = IO.File.ReadAllLines("spell1.dat")
+        IO.File.WriteAllLines("spell1.dat", {"cat"})
+        Try
+            Using game As New Game()
+                game.Start(1, 10)
+                game.Answer(game.AskedWord())
+                game.PumpUntil(Function() game.Text("lblScore") <> "")
+                Assert.Equal(String.Join(Environment.NewLine, "SCOREBOARD", "", "Words: 1", "Correct: 1", "Wrong: 0", "Percent: 100%"),
+                             game.Text("lblScore"))
+            End Using
+        Finally
+            IO.File.WriteAllLines("spell1.dat", list)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub StartClearsTheFaceOfTheLastRound()
         Using game As New Game()
             game.Start(4, 1)
