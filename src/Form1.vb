@@ -231,11 +231,16 @@ Partial Public Class Form1
 
         If CurrentIndex >= SelectedWords.Count Then
             ShowFinalScore()
+            btnStart.Enabled = True
             Return
         End If
 
         CurrentWord = SelectedWords(CurrentIndex)
         AttemptCount = 0
+        ' Start and Submit stay off until the word is asked, so no second round or answer runs
+        ' alongside this one.
+        btnStart.Enabled = False
+        btnSubmit.Enabled = False
         lblStatus.Text = "Get Ready..."
         lblWord.Text = ""
 
@@ -252,6 +257,8 @@ Partial Public Class Form1
         txtAnswer.Visible = True
         btnSubmit.Visible = True
         txtAnswer.Clear()
+        btnStart.Enabled = True
+        btnSubmit.Enabled = True
         txtAnswer.Focus()
     End Function
 
@@ -265,6 +272,8 @@ Partial Public Class Form1
             lblStatus.Text = "CORRECT"
             FaceType = 1
             drawPanel.Invalidate()
+            btnStart.Enabled = False
+            btnSubmit.Enabled = False
             Await Task.Delay(1000)
             Await NextWord()
         Else
@@ -276,6 +285,8 @@ Partial Public Class Form1
                 lblStatus.Text = "Incorrect. Correct spelling: " & CurrentWord
                 FaceType = 2
                 drawPanel.Invalidate()
+                btnStart.Enabled = False
+                btnSubmit.Enabled = False
                 Await Task.Delay(2000)
                 Await NextWord()
             Else

@@ -127,6 +127,7 @@ Public Class Form1Tests
 
             Dim second = game.AskedWord()
             game.Answer(second & "x")
+            game.Answer(second & "x")
             Assert.Equal("Incorrect. Correct spelling: " & second, game.Text("lblStatus"))
             Assert.Equal(2, game.Value("FaceType"))
             Assert.Equal("", game.Text("lblScore"))
@@ -174,25 +175,20 @@ Public Class Form1Tests
         Dim list = IO.File.ReadAllLines("spell1.dat")
         Dim steps As New HashSet(Of Integer)
         Using game As New Game()
-            Dim sinceLastClick = Stopwatch.StartNew()
-            Try
-                For click = 1 To 200
-                    game.Start(1, 10)
-                    sinceLastClick.Restart()
-                    Dim indices = CType(game.Value("SelectedWords"), List(Of String)).Select(Function(w) Array.IndexOf(list, w)).ToList()
+            For click = 1 To 200
+                game.Start(1, 10)
+                Dim indices = CType(game.Value("SelectedWords"), List(Of String)).Select(Function(w) Array.IndexOf(list, w)).ToList()
 
-                    Assert.Equal(10, indices.Count)
-                    Assert.DoesNotContain(-1, indices)
-                    Dim stepSize = indices(1) - indices(0)
-                    Assert.Equal(CInt(game.Value("SkipValue")), stepSize)
-                    Assert.All(Enumerable.Range(1, 9), Sub(i) Assert.Equal(stepSize, indices(i) - indices(i - 1)))
-                    steps.Add(stepSize)
-                    If steps.Count = 4 Then Exit For
-                Next
-            Finally
-                ' Each click left a word pending on its own timers; let them all finish.
-                game.PumpUntil(Function() sinceLastClick.ElapsedMilliseconds > 3500)
-            End Try
+                Assert.Equal(10, indices.Count)
+                Assert.DoesNotContain(-1, indices)
+                Dim stepSize = indices(1) - indices(0)
+                Assert.Equal(CInt(game.Value("SkipValue")), stepSize)
+                Assert.All(Enumerable.Range(1, 9), Sub(i) Assert.Equal(stepSize, indices(i) - indices(i - 1)))
+                steps.Add(stepSize)
+                If steps.Count = 4 Then Exit For
+                ' Start stays off until the round's first word is asked.
+                game.AskedWord()
+            Next
             Assert.Equal(4, steps.Count)
         End Using
     End Sub
