@@ -193,12 +193,12 @@ Partial Public Class Form1
         g.FillEllipse(Brushes.Black, center.X + 25, center.Y - 20, 10, 10)
         g.DrawLine(Pens.Black, center.X, center.Y - 5, center.X, center.Y + 25)
         g.DrawArc(Pens.Black, center.X - 40, center.Y + 30, 80, 50, 180, 180)
-        Dim nose As Point() = {
+        Dim hat As Point() = {
             New Point(center.X - 90, center.Y - 80),
             New Point(center.X + 90, center.Y - 80),
             New Point(center.X, center.Y - 180)
         }
-        g.DrawPolygon(Pens.Black, nose)
+        g.DrawPolygon(Pens.Black, hat)
     End Sub
 
     Private Async Sub btnStart_Click(sender As Object, e As EventArgs)
