@@ -5,7 +5,7 @@ Partial Public Class Form1
     Private CurrentIndex As Integer = 0
     Private CorrectCount As Integer = 0
     Private WrongCount As Integer = 0
-    Private MaxAttempts As Integer = 0
+    Private MaxRetries As Integer = 0
     Private AttemptCount As Integer = 0
     Private NumberOfWords As Integer = 10
     Private SkipValue As Integer = 1
@@ -101,7 +101,7 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Refills WordList and sets MaxAttempts for the chosen level. Levels 4 and 5 share the same
+    ''' Refills WordList and sets MaxRetries for the chosen level. Levels 4 and 5 share the same
     ''' list and retry count.
     ''' </summary>
     Private Sub LoadWords()
@@ -113,18 +113,17 @@ Partial Public Class Form1
         Select Case level
             Case 1
                 fileName = "spell1.dat"
-                ' MaxAttempts counts retries after the first miss, so level 1 ends the word on the
-                ' first wrong answer and level 2 allows two tries.
-                MaxAttempts = 0
+                ' Level 1 ends the word on the first wrong answer and level 2 allows two tries.
+                MaxRetries = 0
             Case 2
                 fileName = "spell2.dat"
-                MaxAttempts = 1
+                MaxRetries = 1
             Case 3
                 fileName = "spell3.dat"
-                MaxAttempts = 2
+                MaxRetries = 2
             Case Else
                 fileName = "spell4.dat"
-                MaxAttempts = 2
+                MaxRetries = 2
         End Select
 
         ' The path is relative to the working directory. A missing file leaves WordList empty, and
@@ -280,7 +279,7 @@ Partial Public Class Form1
             Beep()
             AttemptCount += 1
             ' The word counts as wrong only after the allowed retries are used up.
-            If AttemptCount > MaxAttempts Then
+            If AttemptCount > MaxRetries Then
                 WrongCount += 1
                 lblStatus.Text = "Incorrect. Correct spelling: " & CurrentWord
                 FaceType = 2
